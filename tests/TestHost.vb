@@ -3,6 +3,7 @@ Imports Inventor
 ' Answers the modal dialogs that the add-in and the host open while an action runs: a Windows
 ' Forms timer on the test's thread ticks inside their modal loops, records each box's text and
 ' gives it the next answer (a button's text, the text for an input box, or the item to pick).
+' Visual Basic's InputBox is the one form with a text box.
 Public Class Dialogs
     Implements IDisposable
 
@@ -36,7 +37,7 @@ Public Class Dialogs
                 Texts.Add(form.Text)
                 list.SelectedIndex = list.FindStringExact(NextAnswer(""))
                 answer = If(list.SelectedIndex < 0, "Cancel", "OK")
-            ElseIf form.GetType().Assembly Is GetType(Microsoft.VisualBasic.Interaction).Assembly Then
+            ElseIf Find(Of TextBox)(form).Any() Then
                 Dim box As TextBox = Find(Of TextBox)(form).First()
                 Texts.Add(box.Text)
                 box.Text = NextAnswer(box.Text)
@@ -70,7 +71,16 @@ Public Class Host
     Public ReadOnly LoadTexts As List(Of String)
 
     Public Sub New(ParamArray files() As String)
-        File.Delete(KeyFile)
+        Me.New(False, files)
+    End Sub
+
+    Public Sub New(ByVal keepKeyFile As Boolean, ParamArray files() As String)
+        ' Activate cuts "file:///" from the add-in's code base; under Mono that leaves the path
+        ' without its leading "/", which names the add-in's folder from "/" only. The console
+        ' runner starts in the tests' folder, so the host moves to "/" as the README's commands do.
+        Directory.SetCurrentDirectory("/")
+        Environment.SetEnvironmentVariable("PROCESSOR_ID", "BFEB")
+        If Not keepKeyFile Then File.Delete(KeyFile)
         Globals.briraRa_Addin_Locker = True
         Globals.briraRa_Lic_validation = False
         LoadTexts = Dialogs.Run(Sub() AddIn.Activate(New ApplicationAddInSite(App), True))

@@ -192,10 +192,9 @@ Public Class StandardAddInServer
             ' Remove "file:///" and the assembly file name from the code base.
             Dim iXPath As String = briraRa_CusXmlCodeBase
             iXPath = iXPath.Remove(0, 8)
-            ' The last 16 characters are taken to be the assembly file name with its extension, so
-            ' the folder comes out right only while that name is exactly 16 characters long. The
-            ' trailing slash stays, so file names can be appended directly.
-            iXPath = iXPath.Substring(0, iXPath.Length - 16)
+            ' The assembly's file name with its extension is cut, leaving its folder. The trailing
+            ' slash stays, so file names can be appended directly.
+            iXPath = iXPath.Substring(0, iXPath.Length - System.IO.Path.GetFileName(iXPath).Length)
             briraRa_AddinLicKEYpath = iXPath
             Dim strKeyFile As String = iXPath + "briraRa_LicKEY.txt"
             briraRa_Lic_KeyFileFULLfilenName = strKeyFile
