@@ -74,6 +74,17 @@ Public Class Host
         Me.New(False, files)
     End Sub
 
+    ' Mono's finalizer of a form left open with an owner lays out the disposed owner and ends the
+    ' process, so the windows the tests leave open are disposed before it exits.
+    Shared Sub New()
+        AddHandler AppDomain.CurrentDomain.ProcessExit,
+            Sub()
+                For Each form As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
+                    form.Dispose()
+                Next
+            End Sub
+    End Sub
+
     Public Sub New(ByVal keepKeyFile As Boolean, ParamArray files() As String)
         ' Activate cuts "file:///" from the add-in's code base; under Mono that leaves the path
         ' without its leading "/", which names the add-in's folder from "/" only. The console
