@@ -100,14 +100,10 @@ Namespace Inventor
     Public Class View
         Public Property Top As Integer
         Public Property Left As Integer
-        Public Property Width As Integer
-        Public Property Height As Integer
 
         Public Sub Move(ByVal top As Integer, ByVal left As Integer, ByVal width As Integer, ByVal height As Integer)
             Me.Top = top
             Me.Left = left
-            Me.Width = width
-            Me.Height = height
         End Sub
     End Class
 
@@ -127,15 +123,14 @@ Namespace Inventor
     Public Class ApplicationAddIn
         Public ReadOnly Property DisplayName As String
         Public ReadOnly Property Automation As Object
-        Public Property Activated As Boolean
 
         Friend Sub New(ByVal displayName As String, ByVal automation As Object)
             Me.DisplayName = displayName
             Me.Automation = automation
         End Sub
 
+        ' The stand-in's add-ins are always loaded.
         Public Sub Activate()
-            Activated = True
         End Sub
     End Class
 

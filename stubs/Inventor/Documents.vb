@@ -18,10 +18,6 @@ Namespace Inventor
         kAssemblyComponentDefinitionObject
     End Enum
 
-    Public Enum UnitsTypeEnum
-        kTextUnits
-    End Enum
-
     Friend Module XmlValues
         Friend Function Num(ByVal text As String) As Double
             If String.IsNullOrEmpty(text) Then Return 0
@@ -503,7 +499,6 @@ Namespace Inventor
 
         Public Property Value As Object
             Get
-                If Units = "Text" Then Return _element.@value
                 Return Num(_element.@value)
             End Get
             Set(ByVal value As Object)

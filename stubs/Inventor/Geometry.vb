@@ -48,8 +48,6 @@ Namespace Inventor
     End Class
 
     Public Class Point2d
-        Public Property X As Double
-        Public Property Y As Double
     End Class
 
     Public Class Box

@@ -202,12 +202,6 @@ Namespace Inventor
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _items.Count
-            End Get
-        End Property
-
         Public Sub Clear()
             _items.Clear()
             If _list IsNot Nothing Then _list.Items.Clear()

@@ -6,7 +6,6 @@ Namespace Inventor
     Public Enum SelectionFilterEnum
         kPartFacePlanarFilter
         kAssemblyOccurrenceFilter
-        kAssemblyLeafOccurrenceFilter
     End Enum
 
     Public Enum SelectionDeviceEnum
