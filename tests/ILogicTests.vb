@@ -2,81 +2,93 @@ Imports Inventor
 
 Public Class ILogicTests
 
-    Private Shared Function AssemblyHost() As Host
-        Dim session As New Host(Host.WriteDocument(Host.NewFolder(), "Frame.iam", <assembly/>))
+    ' An assembly Rack.iam with the iLogic forms Setup and Sizes, open and active, behind the licence check.
+    Private Shared Function RackHost(ByVal folder As String, ParamArray forms() As String) As Host
+        Dim rack As XElement = <assembly><property set="Design Tracking Properties" name="Part Number" value="RACK-1"/></assembly>
+        For Each name As String In forms
+            rack.Add(<form name=<%= name %>/>)
+        Next
+        Dim session As New Host(Host.WriteDocument(folder, "Rack.iam", rack))
         session.Unlock()
         Return session
     End Function
 
-    Private Shared Function Automation(ByVal session As Host) As iLogicAutomation
-        Return CType(session.App.ApplicationAddIns.First(Function(a) a.DisplayName.Contains("iLogic")).Automation, iLogicAutomation)
-    End Function
-
     Private Shared Function RuleNames(ByVal session As Host) As IEnumerable(Of String)
-        Return Automation(session).Rules(session.App.ActiveDocument).Cast(Of iLogicRule).Select(Function(r) r.Name)
+        Dim automation As iLogicAutomation = session.App.ApplicationAddIns.First(Function(a) a.DisplayName.Contains("iLogic")).Automation
+        Return automation.Rules(session.App.ActiveDocument).Cast(Of iLogicRule).Select(Function(r) r.Name)
+    End Function
+
+    Private Shared Function FormList(ByVal session As Host) As MiniToolbarDropdown
+        Return session.Toolbar.Controls.OfType(Of MiniToolbarDropdown).Single()
+    End Function
+
+    ' The drop-down's items, read through its 1-based indexer as the add-in reads them.
+    Private Shared Function Items(ByVal forms As MiniToolbarDropdown) As List(Of String)
+        Dim found As New List(Of String)
+        Try
+            Do
+                found.Add(forms(found.Count + 1).Text)
+            Loop
+        Catch ex As ArgumentOutOfRangeException
+        End Try
+        Return found
     End Function
 
     <Fact>
-    Public Sub FormListRunsItsRuleAndTheNextToolbarDeletesTheLeftover()
-        Dim session As Host = AssemblyHost()
-        Dim texts As List(Of String) = session.Press("Interface")
-        Dim run As iLogicRule = Automation(session).RunLog.Single()
-        Assert.Equal("briraRa_FormList", run.Name)
-        Assert.Contains("For Each onames In iLogicForm.FormNames", run.Text)
-        ' Nothing runs the rule's code, so the list parameter is missing and the drop-down stays empty.
-        Assert.Equal({"Unable to add rule. Please contact briraRa Services support center.", "briraRa error: Unable to compose form list"}, texts)
-        Assert.Equal({"briraRa_FormList"}, RuleNames(session))
-
-        session.Press("Interface")
+    Public Sub InterfaceListsTheFormsAndLeavesNoRuleOrParameter()
+        Dim session As Host = RackHost(Host.NewFolder(), "Setup", "Sizes")
+        Assert.Empty(session.Press("Interface"))
+        Assert.Equal({"", "Setup", "Sizes"}, Items(FormList(session)))
         Assert.Empty(RuleNames(session))
-        Assert.Single(Automation(session).RunLog)
+        Assert.Empty(session.App.ActiveDocument.ComponentDefinition.Parameters.UserParameters)
+
+        session = RackHost(Host.NewFolder())
+        Assert.Empty(session.Press("Interface"))
+        Assert.Equal({""}, Items(FormList(session)))
     End Sub
 
     <Fact>
-    Public Sub FormDropDownShowsTheChosenForm()
-        Dim session As Host = AssemblyHost()
+    Public Sub FormDropDownShowsTheChosenFormNonModal()
+        Dim session As Host = RackHost(Host.NewFolder(), "Setup", "Sizes")
         session.Press("Interface")
-        Dim forms As MiniToolbarDropdown = session.Toolbar.Controls.OfType(Of MiniToolbarDropdown).Single()
-        forms.AddItem("Main ""Setup""", "iLogic User-Form")
-        Dialogs.Run(Sub() forms.Select(1))
-        Dim run As iLogicRule = Automation(session).RunLog.Last()
-        Assert.Equal("briraRa_FormSHW", run.Name)
-        Assert.Contains("iLogicForm.Show(""Main """"Setup"""""", FormMode.NonModal)", run.Text)
-        Assert.DoesNotContain("briraRa_FormSHW", RuleNames(session))
+        Assert.Empty(Dialogs.Run(Sub() FormList(session).Select(3)))
+        Dim shown As Form = System.Windows.Forms.Application.OpenForms.Cast(Of Form).Single(Function(f) f.Text = "Sizes")
+        Assert.False(shown.Modal)
+        Assert.Same(session.App.MainWindow, shown.Owner)
+        Assert.Empty(RuleNames(session))
+        shown.Close()
     End Sub
 
     <Fact>
-    Public Sub AllShowsEveryFormAndOnlyDeletesALeftoverRule()
-        Dim session As Host = AssemblyHost()
+    Public Sub AllShowsEveryFormModalAndOnlyDeletesALeftoverRule()
+        Dim session As Host = RackHost(Host.NewFolder(), "Setup", "Sizes")
         session.Press("Interface")
-        session.Tool("All")
-        Dim run As iLogicRule = Automation(session).RunLog.Last()
-        Assert.Equal("briraRa_FormSHW", run.Name)
-        Assert.Contains("For Each onames In iLogicForm.FormNames" & vbCrLf & "iLogicForm.Show(onames)", run.Text)
-        Assert.False(run.IsActive)
-        Assert.DoesNotContain("briraRa_FormSHW", RuleNames(session))
+        Assert.Equal({"Setup", "Sizes"}, session.Tool("All"))
+        Assert.Empty(RuleNames(session))
 
-        Automation(session).AddRule(session.App.ActiveDocument, "briraRa_FormSHW", "leftover")
-        Dim runs As Integer = Automation(session).RunLog.Count
-        session.Tool("All")
-        Assert.Equal(runs, Automation(session).RunLog.Count)
-        Assert.DoesNotContain("briraRa_FormSHW", RuleNames(session))
+        Dim automation As iLogicAutomation = session.App.ApplicationAddIns.First(Function(a) a.DisplayName.Contains("iLogic")).Automation
+        automation.AddRule(session.App.ActiveDocument, "briraRa_FormSHW", "leftover")
+        Assert.Empty(session.Tool("All"))
+        Assert.Empty(RuleNames(session))
     End Sub
 
     <Fact>
-    Public Sub ProjectExportSavesTheDerivedPartThroughARule()
-        Dim session As Host = AssemblyHost()
+    Public Sub ProjectExportSavesTheDerivedPartInTheWorkspace()
+        Dim folder As String = Host.NewFolder()
+        Dim workspace As String = Host.NewFolder()
+        Environment.SetEnvironmentVariable("INVENTOR_WORKSPACE", workspace)
+        Dim session As Host = RackHost(folder)
         session.Press("Interface")
         Globals.briraRa_Addin_Locker = True
         Assert.Equal({"Your Licence Is Not valid."}, session.Tool("Project Export"))
+        Assert.Empty(Directory.GetFiles(workspace))
 
         session.Unlock()
         Assert.Equal({"Export completed ..."}, session.Tool("Project Export"))
-        Dim run As iLogicRule = Automation(session).RunLog.Last()
-        Assert.Equal("briraRa_FormSHW", run.Name)
-        Assert.Contains("oPartDef.ReferenceComponents.DerivedAssemblyComponents.CreateDefinition(oDoc.FullDocumentName)", run.Text)
-        Assert.Contains("oPartDoc.SaveAs(ShrinkwrapFileName, False)", run.Text)
-        Assert.DoesNotContain("briraRa_FormSHW", RuleNames(session))
+        Dim derived As XElement = XElement.Load(Path.Combine(workspace, "RACK-1.ipt")).Element("derived")
+        Assert.Equal(Path.Combine(folder, "Rack.iam"), derived.@assembly)
+        Assert.Equal("true", derived.@linkbroken)
+        Assert.Empty(RuleNames(session))
     End Sub
 
 End Class

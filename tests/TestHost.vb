@@ -2,7 +2,8 @@ Imports Inventor
 
 ' Answers the modal dialogs that the add-in and the host open while an action runs: a Windows
 ' Forms timer on the test's thread ticks inside their modal loops, records each box's text and
-' gives it the next answer (a button's text, the text for an input box, or the item to pick).
+' gives it the next answer (a button's text, the text for an input box, or the item to pick);
+' a modal iLogic form is closed and its caption recorded.
 ' Visual Basic's InputBox is the one form with a text box.
 Public Class Dialogs
     Implements IDisposable
@@ -42,6 +43,12 @@ Public Class Dialogs
                 Texts.Add(box.Text)
                 box.Text = NextAnswer(box.Text)
                 answer = "OK"
+            ElseIf form.Modal AndAlso form.GetType() Is GetType(Form) Then
+                ' A modal iLogic form, a plain window: its caption is recorded and it is closed.
+                Texts.Add(form.Text)
+                _seen.Add(form)
+                form.Close()
+                Continue For
             Else
                 Continue For
             End If

@@ -22,7 +22,7 @@ Public Class ToolbarTests
         Assert.Null(session.Toolbar)
 
         Dim documents As Integer = session.App.Documents.Count
-        OpenToolbar(session)
+        Assert.Empty(OpenToolbar(session))
         Assert.True(session.Toolbar.Visible)
         Assert.Equal({"LT", "RT", "Project Export", "fx", "?", "LB", "RB", "Export DXF", "kFactor DXF", "CSM", "All", "GENERATE ASSEMBLY", "DRW", "DIR"},
                      session.Toolbar.Controls.OfType(Of MiniToolbarButton).Select(Function(b) b.DisplayName))

@@ -45,11 +45,13 @@ Namespace Inventor
         Public ReadOnly Property TransactionManager As New TransactionManager
         Public ReadOnly Property AssemblyOptions As New AssemblyOptions
         Public Property ScreenUpdating As Boolean = True
+        Public Property SilentOperation As Boolean
+        Public ReadOnly Property DesignProjectManager As New DesignProjectManager
 
         Public Sub New()
             CommandManager = New CommandManager(Me)
             Documents = New Documents(Me)
-            ApplicationAddIns.Add(New ApplicationAddIn("iLogic", New iLogicAutomation))
+            ApplicationAddIns.Add(New ApplicationAddIn("iLogic", New iLogicAutomation(Me)))
             For Each name As String In BuiltInCommands
                 Dim command As ButtonDefinition = CommandManager.ControlDefinitions.AddButtonDefinition(name, name, CommandTypesEnum.kShapeEditCmdType, "")
                 AddHandler command.OnExecute, Sub(context) StatusBarText = name
@@ -105,6 +107,21 @@ Namespace Inventor
             Me.Top = top
             Me.Left = left
         End Sub
+    End Class
+
+    Public Class DesignProjectManager
+        Public ReadOnly Property ActiveDesignProject As New DesignProject
+    End Class
+
+    ' The workspace is the folder that the setting INVENTOR_WORKSPACE names, else the user's documents folder.
+    Public Class DesignProject
+        Public ReadOnly Property WorkspacePath As String
+            Get
+                Dim folder As String = Environment.GetEnvironmentVariable("INVENTOR_WORKSPACE")
+                If String.IsNullOrEmpty(folder) Then folder = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+                Return folder
+            End Get
+        End Property
     End Class
 
     Public Class TransactionManager

@@ -1,7 +1,8 @@
 ' Stand-in for Inventor's documents: a document is a file in a plain XML format of this stand-in's
 ' own (<part> or <assembly>), holding only what the add-in reads: sub type, iProperties, user and
 ' model parameters, occurrences (the referenced files), range box, sketches, planar faces,
-' material, flat pattern and unfold methods. The objects read and write that XML; Save writes it back.
+' material, flat pattern, unfold methods, iLogic forms and derived assemblies. The objects read
+' and write that XML; Save writes it back.
 Imports System.Globalization
 
 Namespace Inventor
@@ -10,6 +11,23 @@ Namespace Inventor
         kUnknownDocumentObject
         kPartDocumentObject
         kAssemblyDocumentObject
+    End Enum
+
+    Public Enum UnitsTypeEnum
+        kTextUnits
+    End Enum
+
+    Public Enum DerivedComponentStyleEnum
+        kDeriveAsSingleBodyNoSeams
+    End Enum
+
+    Public Enum DerivedComponentOptionEnum
+        kDerivedIncludeAll
+        kDerivedExcludeAll
+    End Enum
+
+    Public Enum DerivedHolePatchEnum
+        kDerivedPatchNone
     End Enum
 
     Public Enum ObjectTypeEnum
@@ -114,7 +132,7 @@ Namespace Inventor
         Friend ReadOnly Root As XElement
         Friend ReadOnly References As New List(Of Document)
         Friend ReadOnly Rules As New List(Of iLogicRule)
-        Private ReadOnly _fullFileName As String
+        Private _fullFileName As String
         Private ReadOnly _displayName As String
         Private _definition As ComponentDefinition
         Private ReadOnly _browserPanes As New BrowserPanes
@@ -138,6 +156,12 @@ Namespace Inventor
         End Property
 
         Public ReadOnly Property FullFileName As String
+            Get
+                Return _fullFileName
+            End Get
+        End Property
+
+        Public ReadOnly Property FullDocumentName As String
             Get
                 Return _fullFileName
             End Get
@@ -215,6 +239,17 @@ Namespace Inventor
 
         Public Sub Save() Implements _Document.Save
             Root.Save(_fullFileName)
+        End Sub
+
+        ' Unless it saves a copy, the document takes the new file name.
+        Public Sub SaveAs(ByVal fileName As String, ByVal saveCopyAs As Boolean)
+            Root.Save(fileName)
+            If Not saveCopyAs Then _fullFileName = IO.Path.GetFullPath(fileName)
+        End Sub
+
+        ' Lets go of a document that the program created invisibly.
+        Public Sub ReleaseReference()
+            App.Documents.Close(Me)
         End Sub
 
         ' No modelling kernel: an update or rebuild changes nothing here.
@@ -399,6 +434,12 @@ Namespace Inventor
             MyBase.New(doc)
         End Sub
 
+        Public ReadOnly Property ReferenceComponents As ReferenceComponents
+            Get
+                Return New ReferenceComponents(Doc)
+            End Get
+        End Property
+
         Public ReadOnly Property Material As Material
             Get
                 Return New Material With {.Name = If(Doc.Root.Element("material")?.@name, "")}
@@ -418,6 +459,61 @@ Namespace Inventor
                 Return Doc.Root.Elements("face").Select(Function(e) New Face(e.@name, New Plane(Vec(e.@origin), Vec(e.@normal)))).ToList()
             End Get
         End Property
+    End Class
+
+    Public Class ReferenceComponents
+        Public ReadOnly Property DerivedAssemblyComponents As DerivedAssemblyComponents
+
+        Friend Sub New(ByVal doc As Document)
+            DerivedAssemblyComponents = New DerivedAssemblyComponents(doc)
+        End Sub
+    End Class
+
+    ' No modelling kernel: a derived assembly is a <derived assembly="..." style="..."/> element of the
+    ' part, which records the assembly file, the derive style and, once broken, linkbroken="true".
+    Public Class DerivedAssemblyComponents
+        Private ReadOnly _doc As Document
+
+        Friend Sub New(ByVal doc As Document)
+            _doc = doc
+        End Sub
+
+        Public Function CreateDefinition(ByVal fullDocumentName As String) As DerivedAssemblyDefinition
+            Return New DerivedAssemblyDefinition With {.FullDocumentName = fullDocumentName}
+        End Function
+
+        Public Function Add(ByVal definition As DerivedAssemblyDefinition) As DerivedAssemblyComponent
+            Dim element As New XElement("derived", New XAttribute("assembly", definition.FullDocumentName), New XAttribute("style", definition.DeriveStyle.ToString()))
+            _doc.Root.Add(element)
+            Return New DerivedAssemblyComponent(element)
+        End Function
+    End Class
+
+    Public Class DerivedAssemblyDefinition
+        Friend Property FullDocumentName As String
+        Public Property DeriveStyle As DerivedComponentStyleEnum
+        Public Property IncludeAllTopLevelWorkFeatures As DerivedComponentOptionEnum
+        Public Property IncludeAllTopLevelSketches As DerivedComponentOptionEnum
+        Public Property IncludeAllTopLeveliMateDefinitions As DerivedComponentOptionEnum
+        Public Property IncludeAllTopLevelParameters As DerivedComponentOptionEnum
+        Public Property ReducedMemoryMode As Boolean
+        Private _holePatching As DerivedHolePatchEnum
+
+        Public Sub SetHolePatchingOptions(ByVal holePatching As DerivedHolePatchEnum)
+            _holePatching = holePatching
+        End Sub
+    End Class
+
+    Public Class DerivedAssemblyComponent
+        Private ReadOnly _element As XElement
+
+        Friend Sub New(ByVal element As XElement)
+            _element = element
+        End Sub
+
+        Public Sub BreakLinkToFile()
+            _element.@linkbroken = "true"
+        End Sub
     End Class
 
     Public Class Material
@@ -445,7 +541,7 @@ Namespace Inventor
     End Class
 
     ' <parameter name="..." value="..." units="..." expression="..." key="true" comment="..." model="true"/>;
-    ' values are in database units (cm for lengths). Serves the user and the model parameters alike.
+    ' values are in database units (cm for lengths), a text parameter's (units "Text") is its text. Serves the user and the model parameters alike.
     Public Class UserParameters
         Implements IEnumerable
 
@@ -471,7 +567,7 @@ Namespace Inventor
 
         Public Function AddByValue(ByVal name As String, ByVal value As Object, ByVal units As Object) As Parameter
             If _root.Elements("parameter").Any(Function(e) e.@name = name) Then Throw New ArgumentException("The name " & name & " is taken")
-            Dim element As New XElement("parameter", New XAttribute("name", name), New XAttribute("units", CStr(units)))
+            Dim element As New XElement("parameter", New XAttribute("name", name), New XAttribute("units", If(TypeOf units Is UnitsTypeEnum, "Text", CStr(units))))
             If _model Then element.@model = "true"
             _root.Add(element)
             Dim added As New Parameter(element)
@@ -497,8 +593,10 @@ Namespace Inventor
             End Get
         End Property
 
+        ' A text parameter's value is its text.
         Public Property Value As Object
             Get
+                If Units = "Text" Then Return If(_element.@value, "")
                 Return Num(_element.@value)
             End Get
             Set(ByVal value As Object)
