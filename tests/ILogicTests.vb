@@ -2,7 +2,7 @@ Imports Inventor
 
 Public Class ILogicTests
 
-    ' An assembly Rack.iam with the iLogic forms Setup and Sizes, open and active, behind the licence check.
+    ' An assembly Rack.iam (Part Number RACK-1) with the given iLogic forms, open and active, behind the licence check.
     Private Shared Function RackHost(ByVal folder As String, ParamArray forms() As String) As Host
         Dim rack As XElement = <assembly><property set="Design Tracking Properties" name="Part Number" value="RACK-1"/></assembly>
         For Each name As String In forms
@@ -13,9 +13,12 @@ Public Class ILogicTests
         Return session
     End Function
 
+    Private Shared Function Automation(ByVal session As Host) As iLogicAutomation
+        Return CType(session.App.ApplicationAddIns.First(Function(a) a.DisplayName.Contains("iLogic")).Automation, iLogicAutomation)
+    End Function
+
     Private Shared Function RuleNames(ByVal session As Host) As IEnumerable(Of String)
-        Dim automation As iLogicAutomation = session.App.ApplicationAddIns.First(Function(a) a.DisplayName.Contains("iLogic")).Automation
-        Return automation.Rules(session.App.ActiveDocument).Cast(Of iLogicRule).Select(Function(r) r.Name)
+        Return Automation(session).Rules(session.App.ActiveDocument).Cast(Of iLogicRule).Select(Function(r) r.Name)
     End Function
 
     Private Shared Function FormList(ByVal session As Host) As MiniToolbarDropdown
@@ -66,8 +69,7 @@ Public Class ILogicTests
         Assert.Equal({"Setup", "Sizes"}, session.Tool("All"))
         Assert.Empty(RuleNames(session))
 
-        Dim automation As iLogicAutomation = session.App.ApplicationAddIns.First(Function(a) a.DisplayName.Contains("iLogic")).Automation
-        automation.AddRule(session.App.ActiveDocument, "briraRa_FormSHW", "leftover")
+        Automation(session).AddRule(session.App.ActiveDocument, "briraRa_FormSHW", "leftover")
         Assert.Empty(session.Tool("All"))
         Assert.Empty(RuleNames(session))
     End Sub

@@ -163,7 +163,7 @@ Namespace Inventor
 
         Public ReadOnly Property FullDocumentName As String
             Get
-                Return _fullFileName
+                Return FullFileName
             End Get
         End Property
 
@@ -497,10 +497,9 @@ Namespace Inventor
         Public Property IncludeAllTopLeveliMateDefinitions As DerivedComponentOptionEnum
         Public Property IncludeAllTopLevelParameters As DerivedComponentOptionEnum
         Public Property ReducedMemoryMode As Boolean
-        Private _holePatching As DerivedHolePatchEnum
 
+        ' No modelling kernel: there are no holes to patch.
         Public Sub SetHolePatchingOptions(ByVal holePatching As DerivedHolePatchEnum)
-            _holePatching = holePatching
         End Sub
     End Class
 
@@ -541,7 +540,8 @@ Namespace Inventor
     End Class
 
     ' <parameter name="..." value="..." units="..." expression="..." key="true" comment="..." model="true"/>;
-    ' values are in database units (cm for lengths), a text parameter's (units "Text") is its text. Serves the user and the model parameters alike.
+    ' values are in database units (cm for lengths), a text parameter's (units "Text") is its text.
+    ' Serves the user and the model parameters alike.
     Public Class UserParameters
         Implements IEnumerable
 

@@ -74,7 +74,7 @@ Namespace Inventor
             Dim source As String = "Imports System" & vbLf & "Imports Microsoft.VisualBasic" & vbLf & "Imports Inventor" & vbLf &
                 String.Join(vbLf, lines.Where(isImports)) & vbLf &
                 "Public Class ThisRule" & vbLf & "Inherits Inventor.iLogicRuleObjects" & vbLf & body & vbLf & "End Class"
-            Dim references As IEnumerable(Of MetadataReference) = {GetType(Object), GetType(Uri), GetType(Enumerable), GetType(Constants), GetType(Application), GetType(Form)}.
+            Dim references As IEnumerable(Of MetadataReference) = {GetType(Object), GetType(Constants), GetType(Application)}.
                 Select(Function(t) CType(MetadataReference.CreateFromFile(t.Assembly.Location), MetadataReference))
             Dim options As New VisualBasicCompilationOptions(OutputKind.DynamicallyLinkedLibrary, optionStrict:=OptionStrict.Off, optionExplicit:=False, optionInfer:=True)
             Dim compilation As VisualBasicCompilation = VisualBasicCompilation.Create("iLogicRule" & Guid.NewGuid().ToString("N"),
