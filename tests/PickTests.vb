@@ -28,6 +28,14 @@ Public Class PickTests
         Assert.Contains(plate, tip)
         Assert.Contains("Part Number: PN-PLATE", tip)
         Assert.Contains("Stock Number: SN-PLATE", tip)
+
+        ' Cancelling the pick ends the selection with nothing picked, and repeated picking with it.
+        picked = session.App
+        addIn.ifxhunterloop = True
+        Assert.Equal({"briraRa Select an Object"}, Dialogs.Run(Sub() picked = addIn.Pick(SelectionFilterEnum.kAssemblyOccurrenceFilter, session.App), ""))
+        Assert.Null(picked)
+        Assert.False(addIn.ifxhunterloop)
+        Assert.Equal("briraRa Select an Object  Nothing", session.App.StatusBarText)
     End Sub
 
 End Class

@@ -65,6 +65,16 @@ Public Class SheetMetalTests
             Assert.Single(definition.UnfoldMethods.Cast(Of UnfoldMethod).Where(Function(m) m.Name = "kFactor_eltaNia"))
         Next
         Assert.Equal({"Linear", "BendTable", "kFactor_eltaNia"}, three.UnfoldMethods.Cast(Of UnfoldMethod).Select(Function(m) m.Name))
+
+        ' Where the culture's decimal sign is a comma, the dot that the message asks for is taken.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal({""}, session.Tool("kFactor DXF", "0.3"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal(0.3, three.UnfoldMethod.KFactor)
     End Sub
 
     <Fact>
@@ -83,7 +93,8 @@ Public Class SheetMetalTests
         Assert.Equal({"Do you want to convert this document into sheet metal component?", "Select Plane1", "Select Plane2", "2", "Do you want to convert this document into sheet metal component?"}, texts)
         Assert.Equal(Document.SheetMetalSubType, XElement.Load(Path.Combine(folder, "Bracket.ipt")).@subtype)
         Dim bracket As Document = session.App.Documents.Open(Path.Combine(folder, "Bracket.ipt"), False)
-        Assert.Equal(2.0, CType(bracket.ComponentDefinition, SheetMetalComponentDefinition).Thickness.Value)
+        ' The parameter is held in centimetres: 2 mm is 0.2.
+        Assert.Equal(0.2, CType(bracket.ComponentDefinition, SheetMetalComponentDefinition).Thickness.Value, 9)
         Assert.Equal("SheetMetalStylesCmd", session.App.StatusBarText)
         Assert.Null(XElement.Load(Path.Combine(folder, "Other.ipt")).@subtype)
         Assert.Equal("Frame", session.App.ActiveDocument.DisplayName)

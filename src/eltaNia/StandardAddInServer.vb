@@ -495,7 +495,14 @@ Public Class StandardAddInServer
         ' The AddIn will be unloaded either manually by the user or
         ' when the Inventor session is terminated
 
-        ' Release objects.
+        ' Release objects. Setting a WithEvents field to Nothing also detaches its handlers, and
+        ' the mini toolbar is let go as when it is cancelled.
+        m_sampleButton = Nothing
+        m_sampleButton2 = Nothing
+        m_sampleButton3 = Nothing
+        m_sampleButton4 = Nothing
+        m_sampleButton6 = Nothing
+        M_miniToolbar_OnCancel()
         m_uiEvents = Nothing
         g_inventorApplication = Nothing
 
@@ -1131,7 +1138,7 @@ firstloop:
                 OInteraction.StatusBarText = "briraRa Selected Object for analyzation " & sel.Count
                 Dim objSelectedOne = sel.Item(1)
                 ' Definition.Document exists for component occurrences. Other selections throw and
-                ' end in the empty Catch.
+                ' end in the Catch, which stops the interaction.
                 Dim objDocument As Document = objSelectedOne.Definition.Document
                 Dim strDocPath As String = objDocument.FullFileName
                 Dim objPropertySets As PropertySets = objDocument.PropertySets
@@ -1151,13 +1158,21 @@ firstloop:
                 Pick = Nothing
                 OInteraction.StatusBarText = "briraRa Select an Object  Nothing"
             End If
-            If ifxhunterloop = True Then GoTo firstloop
+            If ifxhunterloop = True Then
+                ' Each repeated pick waits for its own select.
+                bStillSelecting = True
+                GoTo firstloop
+            End If
             OInteraction.Stop()
             OSelect = Nothing
             OInteraction = Nothing
 
             Exit Function
         Catch ex As Exception
+            ' A selection whose properties can't be read still ends the interaction.
+            If OInteraction IsNot Nothing Then OInteraction.Stop()
+            OSelect = Nothing
+            OInteraction = Nothing
         End Try
     End Function
 
@@ -1168,6 +1183,12 @@ firstloop:
         ByVal ViewPosition As Inventor.Point2d, _
         ByVal View As Inventor.View) Handles OSelect.OnSelect
         bStillSelecting = False
+    End Sub
+
+    ' Cancelling ends the interaction with no select, so the selection and its repeats end too.
+    Private Sub OInteraction_OnTerminate() Handles OInteraction.OnTerminate
+        bStillSelecting = False
+        ifxhunterloop = False
     End Sub
 
     ' Creates the mini toolbar that holds the tools.
@@ -1566,7 +1587,7 @@ firstloop:
 
                         ' Options follow the "?" as name=value pairs separated by "&".
                         ' InvisibleLayers lists layer names separated by ";".
-                        Dim oDxfFormat As String = "FLAT PATTERN DXF?AcadVersion=2000&RebaseGeometry=True&SimplifySpline=True&InteriorProfilesLayer=IV_INTERIOR_PROFILES&InvisibleLayers=IV_TANGENT;IV_BEND;IV_BEND_DOWN;IV_ARC_CENTERS;IV_FEATURE_PROFILES;IV_FEATURE_PROFILES_DOWN;IV_ALTREP_FRONT;IV_ALTREP_BACK;IV_UNCONSUMED_SKETCHES;IV_ROLL_ANGENT;IV_ROLL&SplineToleranceDouble=0.01"
+                        Dim oDxfFormat As String = "FLAT PATTERN DXF?AcadVersion=2000&RebaseGeometry=True&SimplifySpline=True&InteriorProfilesLayer=IV_INTERIOR_PROFILES&InvisibleLayers=IV_TANGENT;IV_BEND;IV_BEND_DOWN;IV_ARC_CENTERS;IV_FEATURE_PROFILES;IV_FEATURE_PROFILES_DOWN;IV_ALTREP_FRONT;IV_ALTREP_BACK;IV_UNCONSUMED_SKETCHES;IV_ROLL_TANGENT;IV_ROLL&SplineToleranceDouble=0.01"
                         ' One directory per thickness and material
                         Dim stroutputdir As String = oMainDoc.FullFileName
                         ' This drops the 4-character extension .iam.
@@ -1611,12 +1632,15 @@ firstloop:
             oApp.ScreenUpdating = True
             Dim rinputvalue As String
             rinputvalue = InputBox("Please, enter your kFactor value", "Kfactor input")
-            If IsNumeric(rinputvalue) = False Then
+            ' The value is read with a dot as the decimal sign in any culture, and a comma counts as
+            ' a dot, as in the text that is passed on below.
+            Dim dKFactorValue As Double
+            If Double.TryParse(Replace(rinputvalue, ",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, dKFactorValue) = False Then
                 MsgBox("briraRa MiniToolbar Error - The value must be numeric, must contain DOT instead of COMMA, and must be in range between 0.01 and 1")
                 Exit Sub
             End If
             ' The accepted range is above 0 and up to 1, for example 0.44.
-            If (CDbl(rinputvalue) <= 0 Or CDbl(rinputvalue) > 1 Or rinputvalue = "") Then
+            If (dKFactorValue <= 0 Or dKFactorValue > 1 Or rinputvalue = "") Then
                 MsgBox("briraRa MiniToolbar Error - The value must be numeric, must contain DOT instead of COMMA, and must be in range between 0.01 and 1")
                 Exit Sub
             End If
@@ -1745,7 +1769,9 @@ firstloop:
                                     ' This rounds to two decimals with halves away from zero:
                                     ' 1.9999 becomes 2 and 2.344 becomes 2.34.
                                     Dim roundno As Double = Math.Round(oSheetMetalThicknessValue, 2, MidpointRounding.AwayFromZero)
-                                    oShtMetalCompDef.Thickness.Value = roundno
+                                    ' The parameter is held in centimetres, so the millimetres are
+                                    ' divided by 10.
+                                    oShtMetalCompDef.Thickness.Value = roundno / 10
                                 Catch
                                 End Try
                                 ' Saving before the reopen keeps the conversion and thickness on

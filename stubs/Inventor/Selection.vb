@@ -1,6 +1,6 @@
 ' Stand-in for Inventor's interactive selection: the host shows what can be picked (the active
 ' assembly's occurrences, or the active part's planar faces) in a small pick window; the choice
-' selects the object and raises OnSelect.
+' selects the object and raises OnSelect; Cancel ends the interaction and raises OnTerminate.
 Namespace Inventor
 
     Public Enum SelectionFilterEnum
@@ -40,6 +40,7 @@ Namespace Inventor
         Private ReadOnly _app As Application
         Private _window As PickWindow
         Public Property SelectionActive As Boolean
+        Public Event OnTerminate()
         Public ReadOnly Property SelectEvents As New SelectEvents
 
         Friend Sub New(ByVal app As Application)
@@ -64,7 +65,7 @@ Namespace Inventor
                 choices = CType(definition, PartComponentDefinition).Faces.ToArray()
             End If
             _window = New PickWindow(StatusBarText, choices)
-            AddHandler _window.FormClosed, Sub() If _window.Picked IsNot Nothing Then SelectEvents.Select(_window.Picked)
+            AddHandler _window.FormClosed, Sub() If _window.Picked IsNot Nothing Then SelectEvents.Select(_window.Picked) Else RaiseEvent OnTerminate()
             _window.Show(_app.MainWindow)
         End Sub
 
