@@ -17,11 +17,11 @@ Public Class StandardAddInServer
     ''' WithEvents is needed to receive OnResetRibbonInterface.
     ''' </summary>
     Private WithEvents m_uiEvents As Inventor.UserInterfaceEvents
-    Private WithEvents m_sampleButton As Inventor.ButtonDefinition
-    Private WithEvents m_sampleButton2 As Inventor.ButtonDefinition
-    Private WithEvents m_sampleButton3 As Inventor.ButtonDefinition
-    Private WithEvents m_sampleButton4 As Inventor.ButtonDefinition
-    Private WithEvents m_sampleButton6 As Inventor.ButtonDefinition
+    Private WithEvents m_helpButton As Inventor.ButtonDefinition
+    Private WithEvents m_interfaceButton As Inventor.ButtonDefinition
+    Private WithEvents m_licensingButton As Inventor.ButtonDefinition
+    Private WithEvents m_automateButton As Inventor.ButtonDefinition
+    Private WithEvents m_copyDesignButton As Inventor.ButtonDefinition
 
 #Region "ApplicationAddInServer Members"
 
@@ -44,13 +44,13 @@ Public Class StandardAddInServer
         Dim ControlDefs As ControlDefinitions = g_inventorApplication.CommandManager.ControlDefinitions
 
         ' Create the button definitions.
-        m_sampleButton6 = ControlDefs.AddButtonDefinition("Copy Design", "briraRa_CopyDesign", CommandTypesEnum.kShapeEditCmdType, AddInClientID(), "Copy Design Tool", "This button provides briraRa Copy Design service", smallIcon, bigIcon, ButtonDisplayEnum.kDisplayTextInLearningMode)
+        m_copyDesignButton = ControlDefs.AddButtonDefinition("Copy Design", "briraRa_CopyDesign", CommandTypesEnum.kShapeEditCmdType, AddInClientID(), "Copy Design Tool", "This button provides briraRa Copy Design service", smallIcon, bigIcon, ButtonDisplayEnum.kDisplayTextInLearningMode)
         ' Internal names must be unique within Inventor. The handlers below are tied to these
         ' definitions through WithEvents.
-        m_sampleButton4 = ControlDefs.AddButtonDefinition("Automate", "Automate", CommandTypesEnum.kShapeEditCmdType, AddInClientID(), "Main Distribution Tool", "www.vendor.example", smallIcon, bigIcon, ButtonDisplayEnum.kDisplayTextInLearningMode)
-        m_sampleButton2 = ControlDefs.AddButtonDefinition("Interface", "briraRa_Selection", CommandTypesEnum.kShapeEditCmdType, AddInClientID(), "Selection Tool", "This button calls briraRa interface", smallIcon, bigIcon, ButtonDisplayEnum.kDisplayTextInLearningMode)
-        m_sampleButton3 = ControlDefs.AddButtonDefinition("Licensing", "briraRa_FDistribution", CommandTypesEnum.kShapeEditCmdType, AddInClientID(), "Licencing info", "This button calls License manager.", smallIcon, bigIcon, ButtonDisplayEnum.kDisplayTextInLearningMode)
-        m_sampleButton = ControlDefs.AddButtonDefinition("Help", "briraRa_PDistribution", CommandTypesEnum.kShapeEditCmdType, AddInClientID(), "Main Distribution Tool", "www.vendor.example", smallIcon, bigIcon, ButtonDisplayEnum.kDisplayTextInLearningMode)
+        m_automateButton = ControlDefs.AddButtonDefinition("Automate", "Automate", CommandTypesEnum.kShapeEditCmdType, AddInClientID(), "Main Distribution Tool", "www.vendor.example", smallIcon, bigIcon, ButtonDisplayEnum.kDisplayTextInLearningMode)
+        m_interfaceButton = ControlDefs.AddButtonDefinition("Interface", "briraRa_Selection", CommandTypesEnum.kShapeEditCmdType, AddInClientID(), "Selection Tool", "This button calls briraRa interface", smallIcon, bigIcon, ButtonDisplayEnum.kDisplayTextInLearningMode)
+        m_licensingButton = ControlDefs.AddButtonDefinition("Licensing", "briraRa_FDistribution", CommandTypesEnum.kShapeEditCmdType, AddInClientID(), "Licencing info", "This button calls License manager.", smallIcon, bigIcon, ButtonDisplayEnum.kDisplayTextInLearningMode)
+        m_helpButton = ControlDefs.AddButtonDefinition("Help", "briraRa_PDistribution", CommandTypesEnum.kShapeEditCmdType, AddInClientID(), "Main Distribution Tool", "www.vendor.example", smallIcon, bigIcon, ButtonDisplayEnum.kDisplayTextInLearningMode)
 
         ' Inventor keeps an add-in's ribbon controls between sessions, so the panels are built
         ' only on the first load. Later loads recreate only the button definitions. A ribbon reset
@@ -497,11 +497,11 @@ Public Class StandardAddInServer
 
         ' Release objects. Setting a WithEvents field to Nothing also detaches its handlers, and
         ' the mini toolbar is let go as when it is cancelled.
-        m_sampleButton = Nothing
-        m_sampleButton2 = Nothing
-        m_sampleButton3 = Nothing
-        m_sampleButton4 = Nothing
-        m_sampleButton6 = Nothing
+        m_helpButton = Nothing
+        m_interfaceButton = Nothing
+        m_licensingButton = Nothing
+        m_automateButton = Nothing
+        m_copyDesignButton = Nothing
         M_miniToolbar_OnCancel()
         m_uiEvents = Nothing
         g_inventorApplication = Nothing
@@ -545,12 +545,12 @@ Public Class StandardAddInServer
         Dim aRibbonPanel3 As Inventor.RibbonPanel = aIFCRibbonTab.RibbonPanels.Add("briraRa Serv PT", "briraRa_ServRINPrt", AddInClientID(), "", False)
         ' The Assembly panel gets Interface, Licensing and Help. The ZeroDoc panel, shown with no
         ' document open, gets Copy Design, Licensing and Help. The Part panel stays empty.
-        aRibbonPanel.CommandControls.AddButton(m_sampleButton2, False, True, "", False)
-        aRibbonPanel.CommandControls.AddButton(m_sampleButton3, False, True, "", False)
-        aRibbonPanel.CommandControls.AddButton(m_sampleButton, False, True, "", False)
-        aRibbonPanel2.CommandControls.AddButton(m_sampleButton6, False, True, "", False)
-        aRibbonPanel2.CommandControls.AddButton(m_sampleButton3, False, True, "", False)
-        aRibbonPanel2.CommandControls.AddButton(m_sampleButton, False, True, "", False)
+        aRibbonPanel.CommandControls.AddButton(m_interfaceButton, False, True, "", False)
+        aRibbonPanel.CommandControls.AddButton(m_licensingButton, False, True, "", False)
+        aRibbonPanel.CommandControls.AddButton(m_helpButton, False, True, "", False)
+        aRibbonPanel2.CommandControls.AddButton(m_copyDesignButton, False, True, "", False)
+        aRibbonPanel2.CommandControls.AddButton(m_licensingButton, False, True, "", False)
+        aRibbonPanel2.CommandControls.AddButton(m_helpButton, False, True, "", False)
     End Sub
 
     Private Sub m_uiEvents_OnResetRibbonInterface(ByVal Context As Inventor.NameValueMap) Handles m_uiEvents.OnResetRibbonInterface
@@ -558,7 +558,7 @@ Public Class StandardAddInServer
         AddToUserInterface()
     End Sub
 
-    Private Sub m_sampleButton4_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_sampleButton4.OnExecute
+    Private Sub m_automateButton_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_automateButton.OnExecute
 
         Try
             Dim oApp As Inventor.Application = g_inventorApplication
@@ -865,7 +865,7 @@ Public Class StandardAddInServer
 
     End Sub
 
-    Private Sub m_sampleButton_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_sampleButton.OnExecute
+    Private Sub m_helpButton_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_helpButton.OnExecute
         ' Opens the help web site
         Try
             System.Diagnostics.Process.Start("http://www.vendor.example/")
@@ -888,7 +888,7 @@ Public Class StandardAddInServer
 
     End Sub
 
-    Private Sub m_sampleButton2_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_sampleButton2.OnExecute
+    Private Sub m_interfaceButton_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_interfaceButton.OnExecute
         If briraRa_Addin_Locker = True Then
             MsgBox("Your Licence is not valid.")
         Else
@@ -929,7 +929,7 @@ Public Class StandardAddInServer
         End If
     End Sub
 
-    Private Sub m_sampleButton6_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_sampleButton6.OnExecute
+    Private Sub m_copyDesignButton_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_copyDesignButton.OnExecute
         Try
             If briraRa_Addin_Locker = True Then
 
@@ -946,7 +946,7 @@ Public Class StandardAddInServer
     End Sub
 
     ' Licence manager
-    Private Sub m_sampleButton3_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_sampleButton3.OnExecute
+    Private Sub m_licensingButton_OnExecute(ByVal Context As Inventor.NameValueMap) Handles m_licensingButton.OnExecute
         Try
             ' Both flags must agree. A missing key file sets only briraRa_Addin_Locker.
             If (briraRa_Lic_validation = True And briraRa_Addin_Locker = False) Then
