@@ -536,13 +536,13 @@ Public Class StandardAddInServer
 
         Dim aAssyRibbon As Inventor.Ribbon = g_inventorApplication.UserInterfaceManager.Ribbons.Item("Assembly")
         Dim aZeroRibbon As Inventor.Ribbon = g_inventorApplication.UserInterfaceManager.Ribbons.Item("ZeroDoc")
-        Dim aIFCRibbon As Inventor.Ribbon = g_inventorApplication.UserInterfaceManager.Ribbons.Item("Part")
+        Dim aPartRibbon As Inventor.Ribbon = g_inventorApplication.UserInterfaceManager.Ribbons.Item("Part")
         Dim aAssyRibbonTab As Inventor.RibbonTab = aAssyRibbon.RibbonTabs.Item("id_TabTools")
-        Dim aIFCRibbonTab As Inventor.RibbonTab = aIFCRibbon.RibbonTabs.Item("id_TabTools")
+        Dim aPartRibbonTab As Inventor.RibbonTab = aPartRibbon.RibbonTabs.Item("id_TabTools")
         Dim aZeroRibbonTab As Inventor.RibbonTab = aZeroRibbon.RibbonTabs.Item("id_TabTools")
         Dim aRibbonPanel As Inventor.RibbonPanel = aAssyRibbonTab.RibbonPanels.Add("briraRa Services", "briraRa_ServRIBBON", AddInClientID(), "", False)
         Dim aRibbonPanel2 As Inventor.RibbonPanel = aZeroRibbonTab.RibbonPanels.Add("briraRa Services CD", "briraRa_ServRIBBONCD", AddInClientID(), "", False)
-        Dim aRibbonPanel3 As Inventor.RibbonPanel = aIFCRibbonTab.RibbonPanels.Add("briraRa Serv PT", "briraRa_ServRINPrt", AddInClientID(), "", False)
+        Dim aRibbonPanel3 As Inventor.RibbonPanel = aPartRibbonTab.RibbonPanels.Add("briraRa Serv PT", "briraRa_ServRINPrt", AddInClientID(), "", False)
         ' The Assembly panel gets Interface, Licensing and Help. The ZeroDoc panel, shown with no
         ' document open, gets Copy Design, Licensing and Help. The Part panel stays empty.
         aRibbonPanel.CommandControls.AddButton(m_interfaceButton, False, True, "", False)
