@@ -1559,29 +1559,28 @@ firstloop:
                         End Try
 
                         ' The file name is the stock number, or the display name if it is empty
-                        Dim dxfpathedtDlg As String
+                        Dim dxfFileName As String
                         Dim oPropsSets As Inventor.PropertySets = oDoc.PropertySets
                         Dim oDesignProps As Inventor.PropertySet = oPropsSets.Item("Design Tracking Properties")
                         Dim oStockNumberProp As Inventor.Property = oDesignProps.Item("Stock Number")
                         ' Parts that share a stock number, thickness and material map to the same
                         ' file name.
                         If oStockNumberProp.Value.ToString() = "" Then
-                            dxfpathedtDlg = oDoc.DisplayName.ToString() & ".dxf"
+                            dxfFileName = oDoc.DisplayName & ".dxf"
                         Else
-                            dxfpathedtDlg = oStockNumberProp.Value & ".dxf"
+                            dxfFileName = oStockNumberProp.Value & ".dxf"
                         End If
                         Dim oPartMat As Object = oDoc.ComponentDefinition.Material.Name
                         ' The part is opened visibly. Close(True) below closes it again without
                         ' saving.
                         oApp.Documents.Open(oDoc.FullFileName, True)
                         ' Get the thickness info.
-                        Dim asmSheetMetalDef As SheetMetalComponentDefinition = oDoc.ComponentDefinition
-                        asmSheetMetalDef.FlatPattern.Edit()
+                        oSheetMetalDef.FlatPattern.Edit()
                         Dim oFPThickInV As Object
                         ' Inventor API lengths are in centimetres, so multiplying by 10 gives
                         ' millimetres: 0.15 cm becomes 1.5. The number becomes text in the current
                         ' culture, so the folder name may read 1,5.
-                        oFPThickInV = asmSheetMetalDef.Thickness.Value * 10 'thickness in mm
+                        oFPThickInV = oSheetMetalDef.Thickness.Value * 10 'thickness in mm
 
                         Dim oDataIO As DataIO = oDoc.ComponentDefinition.DataIO
 
@@ -1600,7 +1599,7 @@ firstloop:
                             System.IO.Directory.CreateDirectory(oPartDxfDir)
                         End If
                         'Write the DXF file.
-                        oDataIO.WriteDataToFile(oDxfFormat, oPartDxfDir & dxfpathedtDlg)
+                        oDataIO.WriteDataToFile(oDxfFormat, oPartDxfDir & dxfFileName)
                         oDoc.Close(True)
                     Else
                     End If
