@@ -1644,10 +1644,8 @@ firstloop:
                 Exit Sub
             End If
             Try
-                Dim rinputvalueString As String
-                rinputvalueString = rinputvalue.ToString
                 ' Use a dot as decimal separator
-                For Each rval In rinputvalueString
+                For Each rval In rinputvalue
                     ' A comma is written as a dot before the value is passed on, so 0,44 becomes
                     ' 0.44.
                     If CStr(rval) = "," Then
@@ -1671,8 +1669,6 @@ firstloop:
 
                             Dim sMethodName As String
                             sMethodName = "kFactor_eltaNia"
-                            Dim factor As String
-                            factor = rtoinput
                             Dim oLinearMethod As UnfoldMethod
                             Dim oUnfoldMethod As UnfoldMethod
                             Try
@@ -1702,7 +1698,7 @@ firstloop:
                             Try
                                 ' The k-factor is passed as text, and the new method then becomes
                                 ' the active one for this part.
-                                oLinearMethod = oSheetMetalDef.UnfoldMethods.AddLinearUnfoldMethod(sMethodName, factor)
+                                oLinearMethod = oSheetMetalDef.UnfoldMethods.AddLinearUnfoldMethod(sMethodName, rtoinput)
                                 oSheetMetalDef.UnfoldMethod = oLinearMethod
                             Catch
                                 MsgBox("briraRa MiniToolbar Error - Activating brirara method")
