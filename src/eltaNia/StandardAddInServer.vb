@@ -1721,22 +1721,20 @@ firstloop:
     Private Sub M_button17_OnClick() Handles M_button17.OnClick
         Dim oApp As Inventor.Application
         Dim oDocMain As Document
-        Dim oPartDoc As Document
         Try
             oApp = g_inventorApplication
             oDocMain = oApp.ActiveDocument
-            oPartDoc = oApp.ActiveDocument
-            If oPartDoc.DocumentType <> DocumentTypeEnum.kAssemblyDocumentObject Then
+            If oDocMain.DocumentType <> DocumentTypeEnum.kAssemblyDocumentObject Then
                 Exit Sub
             End If
             ' Every part at any depth is offered once. No moves on to the next part, and Cancel
             ' stops the loop.
-            For Each avdoc As Document In oApp.ActiveDocument.AllReferencedDocuments
-                Dim oDef As ComponentDefinition = avdoc.ComponentDefinition
+            For Each oRefDoc As Document In oApp.ActiveDocument.AllReferencedDocuments
+                Dim oDef As ComponentDefinition = oRefDoc.ComponentDefinition
                 Try
                     If oDef.Type = ObjectTypeEnum.kPartComponentDefinitionObject Then
-                        Dim odocavchil As Inventor._Document
-                        odocavchil = oApp.Documents.Open(avdoc.FullFileName, True)
+                        Dim oOpenedDoc As Inventor._Document
+                        oOpenedDoc = oApp.Documents.Open(oRefDoc.FullFileName, True)
 
                         Dim iConvertAnswer As MsgBoxResult = MsgBox("Do you want to convert this document into sheet metal component?",
                            MsgBoxStyle.YesNoCancel, "eltaNia Addin - Convert to sheet metal")
@@ -1753,11 +1751,11 @@ firstloop:
                                 ' multiplying by 10 gives millimetres for the message below.
                                 dMincalcDist = oApp.MeasureTools.GetMinimumDistance(oSelPlane1, oSelPlane2)
                                 ' Sheet metal sub type
-                                avdoc.SubType = "{9C464203-9BAE-11D3-8BAD-0060B0CE6BB4}"
+                                oRefDoc.SubType = "{9C464203-9BAE-11D3-8BAD-0060B0CE6BB4}"
 
                                 ' The SubType assignment above converts the part, so its
                                 ' definition is now a SheetMetalComponentDefinition.
-                                Dim oShtMetalCompDef As SheetMetalComponentDefinition = avdoc.ComponentDefinition
+                                Dim oShtMetalCompDef As SheetMetalComponentDefinition = oRefDoc.ComponentDefinition
                                 Dim oSheetMetalThicknessValue As Double = dMincalcDist * 10
                                 MsgBox(oSheetMetalThicknessValue, MsgBoxStyle.Information, "Information")
                                 Try
@@ -1772,20 +1770,20 @@ firstloop:
                                 ' Saving before the reopen keeps the conversion and thickness on
                                 ' disk.
                                 Try
-                                    odocavchil.Save()
-                                    odocavchil.Close(False)
+                                    oOpenedDoc.Save()
+                                    oOpenedDoc.Close(False)
                                 Catch
                                 End Try
 
                                 ' Apply the sheet metal styles
                                 Try
-                                    odocavchil = oApp.Documents.Open(avdoc.FullFileName, True)
+                                    oOpenedDoc = oApp.Documents.Open(oRefDoc.FullFileName, True)
                                     Dim oCommandStyles As ControlDefinition = oApp.CommandManager.ControlDefinitions.Item("SheetMetalStylesCmd")
                                     ' Execute2(True) runs the command synchronously, so the save
                                     ' below happens after the styles dialog.
                                     oCommandStyles.Execute2(True)
-                                    odocavchil.Save()
-                                    odocavchil.Close(False)
+                                    oOpenedDoc.Save()
+                                    oOpenedDoc.Close(False)
                                 Catch ex As Exception
                                 End Try
 
@@ -1793,10 +1791,10 @@ firstloop:
                                 MsgBox("Some error occurred, make sure the selected file is not read-only or a library item.", MsgBoxStyle.Critical)
                             End Try
                         ElseIf iConvertAnswer = MsgBoxResult.Cancel Then
-                            odocavchil.Close(False)
+                            oOpenedDoc.Close(False)
                             Exit For
                         End If
-                        odocavchil.Close(False)
+                        oOpenedDoc.Close(False)
                     End If
                 Catch
                 End Try
