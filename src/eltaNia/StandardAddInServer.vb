@@ -2064,8 +2064,6 @@ firstloop:
                     ' Both are restored after the End If below.
                     oApp.AssemblyOptions.DeferUpdate = True
                     oApp.ScreenUpdating = False
-                    Dim AssyDoc As AssemblyDocument
-                    AssyDoc = oApp.ActiveDocument
 
                     ' Documents with this authority are skipped
                     Dim briraRaAuthorityValue As String
@@ -2092,7 +2090,7 @@ firstloop:
                                         For Each iParam_01 As Inventor.Parameter In oApp.ActiveDocument.Componentdefinition.Parameters.UserParameters
                                             ' iseepar holds the parameter being copied, so the
                                             ' error message can name it.
-                                            iseepar = iParam_01.Name.ToString
+                                            iseepar = iParam_01.Name
                                             ' Only key parameters are pushed, and they stay key
                                             ' parameters in the target.
                                             If iParam_01.IsKey = True Then
@@ -2102,7 +2100,7 @@ firstloop:
                                                     ' If the same name exists with other units, the add
                                                     ' fails too and ends this document's pass in the
                                                     ' outer Catch.
-                                                    oThisdoc.ComponentDefinition.Parameters.UserParameters(iParam_01.Name).Value = (iParam_01.Value)
+                                                    oThisdoc.ComponentDefinition.Parameters.UserParameters(iParam_01.Name).Value = iParam_01.Value
                                                     oThisdoc.ComponentDefinition.Parameters.UserParameters.Item(iParam_01.Name).IsKey = True
                                                 Catch
                                                     ' The parameter does not exist yet
@@ -2112,9 +2110,7 @@ firstloop:
                                             End If
                                         Next
                                     Catch
-                                        Dim hhsfull As String
-                                        hhsfull = oThisdoc.FullFileName
-                                        MsgBox("Error: Same parameter with diffrent type > " + iseepar + " Please contact briraRa Services support center." + hhsfull + "...<")
+                                        MsgBox("Error: Same parameter with diffrent type > " + iseepar + " Please contact briraRa Services support center." + oThisdoc.FullFileName + "...<")
                                     End Try
                                 Else
                                 End If
@@ -2142,10 +2138,10 @@ firstloop:
 
                                 Try
                                     For Each iParam_02 As Inventor.Parameter In oApp.ActiveDocument.Componentdefinition.Parameters.UserParameters
-                                        iseepar = iParam_02.Name.ToString
+                                        iseepar = iParam_02.Name
                                         If iParam_02.IsKey = True Then
                                             Try
-                                                oDocpart.ComponentDefinition.Parameters.UserParameters(iParam_02.Name).Value = (iParam_02.Value)
+                                                oDocpart.ComponentDefinition.Parameters.UserParameters(iParam_02.Name).Value = iParam_02.Value
                                                 oDocpart.ComponentDefinition.Parameters.UserParameters.Item(iParam_02.Name).IsKey = True
                                             Catch
                                                 ' The parameter does not exist yet
@@ -2155,9 +2151,7 @@ firstloop:
                                         End If
                                     Next
                                 Catch
-                                    Dim hhsfull As String
-                                    hhsfull = oDocpart.FullFileName
-                                    MsgBox("Error: Same parameter with diffrent type > " + iseepar + " Please contact briraRa Services support center." + hhsfull + "...<")
+                                    MsgBox("Error: Same parameter with diffrent type > " + iseepar + " Please contact briraRa Services support center." + oDocpart.FullFileName + "...<")
                                 End Try
                             End If
                         Next
@@ -2181,15 +2175,15 @@ firstloop:
                                     ' empty entry from a trailing ";" matches nothing.
                                     Dim words As String() = iParTxt.Split(New [Char]() {";"c})
                                     For Each word As String In words
-                                        For Each idocname As Object In oApp.ActiveDocument.AllReferencedDocuments
-                                            If idocname.DocumentType = DocumentTypeEnum.kAssemblyDocumentObject Then
-                                                Dim oAssyDocname As AssemblyDocument = idocname
+                                        For Each oRefDoc As Object In oApp.ActiveDocument.AllReferencedDocuments
+                                            If oRefDoc.DocumentType = DocumentTypeEnum.kAssemblyDocumentObject Then
+                                                Dim oAssyDocname As AssemblyDocument = oRefDoc
                                                 Dim FullName2 As String = oAssyDocname.FullFileName
-                                                Dim list2 As New IO.FileInfo(FullName2)
-                                                Dim iName2 As String = list2.Name
+                                                Dim oFileInfo As New IO.FileInfo(FullName2)
+                                                Dim iName2 As String = oFileInfo.Name
                                                 Try
                                                     If word = iName2 Then
-                                                        iseepar = iParam_03.Name.ToString
+                                                        iseepar = iParam_03.Name
                                                         Try
                                                             ' This pass runs last, so a key parameter that is
                                                             ' also named in a comment ends up non-key in those
@@ -2207,16 +2201,16 @@ firstloop:
                                             Else
                                             End If
                                         Next
-                                        For Each idocname As Object In oApp.ActiveDocument.AllReferencedDocuments
-                                            If idocname.DocumentType = DocumentTypeEnum.kPartDocumentObject Then
-                                                Dim oPartDocname As PartDocument = idocname
+                                        For Each oRefDoc As Object In oApp.ActiveDocument.AllReferencedDocuments
+                                            If oRefDoc.DocumentType = DocumentTypeEnum.kPartDocumentObject Then
+                                                Dim oPartDocname As PartDocument = oRefDoc
                                                 Dim FullName2 As String = oPartDocname.FullFileName
-                                                Dim list2 As New IO.FileInfo(FullName2)
-                                                Dim iName2 As String = list2.Name
+                                                Dim oFileInfo As New IO.FileInfo(FullName2)
+                                                Dim iName2 As String = oFileInfo.Name
 
                                                 Try
                                                     If word = iName2 Then
-                                                        iseepar = iParam_03.Name.ToString
+                                                        iseepar = iParam_03.Name
                                                         Try
                                                             oPartDocname.ComponentDefinition.Parameters.UserParameters.Item(iParam_03.Name).Value = iParam_03.Value
                                                             oPartDocname.ComponentDefinition.Parameters.UserParameters.Item(iParam_03.Name).IsKey = False
