@@ -757,7 +757,7 @@ Public Class StandardAddInServer
                         For Each sl In sk.SketchLines
                             MsgBox("for each Line")
                             countline = countline + 1
-                            Dim wpName As String = sk.Name.ToString + countline.ToString
+                            Dim wpName As String = sk.Name + countline.ToString
 
                             Dim WP_Sketch As WorkPlane
                             Try
@@ -774,7 +774,7 @@ Public Class StandardAddInServer
                                     Dim d As Double
                                     Dim dp As Integer
                                     Dim TI As String
-                                    Dim ischar1 As String
+                                    Dim strUnits As String
                                     ' This is an OLE date as a day count. Assigning it to an
                                     ' Integer rounds it to a whole day, so the name is the day
                                     ' number followed by the parameter index. A second run on the
@@ -784,8 +784,8 @@ Public Class StandardAddInServer
                                     dp = d
                                     TI = "briraRa_PID_" & dp & paramcountX.ToString()
 
-                                    ischar1 = p.Units.ToString
-                                    oPartCompDef2.Parameters.UserParameters.AddByValue(TI, valueXYXZ, ischar1)
+                                    strUnits = p.Units
+                                    oPartCompDef2.Parameters.UserParameters.AddByValue(TI, valueXYXZ, strUnits)
                                     p.Expression = TI
                                     ' Doubling the driving value lets the extents before and after
                                     ' the rebuild show which side of the box moved.
