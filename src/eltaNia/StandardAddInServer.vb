@@ -1103,9 +1103,7 @@ Public Class StandardAddInServer
 
     Public Function Pick(ByVal filter As Inventor.SelectionFilterEnum, ByVal oAppOselect As Inventor.Application) As Object
         Try
-            Dim oApp As Inventor.Application
-            oApp = g_inventorApplication
-            oAppOselect = oApp
+            oAppOselect = g_inventorApplication
 
             'Start selection.
             bStillSelecting = True
@@ -1813,7 +1811,7 @@ firstloop:
             Dim oDoc As Document
             oDoc = oApp.ActiveDocument
             Dim oBrowserNode As BrowserNode
-            oBrowserNode = oApp.ActiveDocument.BrowserPanes.ActivePane.TopNode
+            oBrowserNode = oDoc.BrowserPanes.ActivePane.TopNode
             oBrowserNode.DoSelect()
             Dim oCommandS As ControlDefinition
             oCommandS = oApp.CommandManager.ControlDefinitions.Item("CMxOpenDrawingCmd")
@@ -1887,9 +1885,9 @@ firstloop:
             wp_XNN.Name = "briraRa_XNN"
             wp_XNX = oCompDefn.WorkPoints.AddFixed(oApp.TransientGeometry.CreatePoint(maxX, minY, maxZ), False)
             wp_XNX.Name = "briraRa_XNX"
-            Dim iADDDINS = oCompDefn.WorkPlanes.Item(New Object)
-            iADDDINS.SetByThreePoints(wp_XXN, wp_XNN, wp_NNN)
-            iADDDINS.Name = "ssssss"
+            Dim oWorkPlane = oCompDefn.WorkPlanes.Item(New Object)
+            oWorkPlane.SetByThreePoints(wp_XXN, wp_XNN, wp_NNN)
+            oWorkPlane.Name = "ssssss"
 
         Catch
             MsgBox("briraRa MiniToolbar Error - TB015")
