@@ -37,7 +37,7 @@ Module Globals
             Dim guidAttr As System.Runtime.InteropServices.GuidAttribute = CType(attributes(0), System.Runtime.InteropServices.GuidAttribute)
             ' Wraps the GUID in braces, giving the "{xxxxxxxx-xxxx-xxxx-xxxx-xxxxxxxxxxxx}" form
             ' of a client ID.
-            clientId = "{" & guidAttr.Value.ToString() & "}"
+            clientId = "{" & guidAttr.Value & "}"
         Catch ex As Exception
         End Try
         Return clientId
